@@ -281,6 +281,7 @@ Public Class AnmFile
                     mpalPalette.Entries(i) = anm.mpalPalette.Entries(i)
                 Next i
                 mblnCompressed = anm.mblnCompressed
+                mintLastArgbIndex = -1
             End If
             ReDim Preserve mbmpFrameImage(mintFrameCount + fc - 1)
             ReDim Preserve mintFrameLeft(mintFrameCount + fc - 1)
@@ -369,6 +370,7 @@ Public Class AnmFile
                     mpalPalette.Entries(i) = anm.mpalPalette.Entries(i)
                 Next i
                 mblnCompressed = anm.mblnCompressed
+                mintLastArgbIndex = -1
             End If
             ReDim Preserve mbmpFrameImage(mintFrameCount + fc - 1)
             ReDim Preserve mintFrameLeft(mintFrameCount + fc - 1)
@@ -785,6 +787,7 @@ Public Class AnmFile
         For i = 0 To 255
             mpalPalette.Entries(i) = palette.Entries(i)
         Next i
+        mintLastArgbIndex = -1
         ' Only each frame's palette is replaced. Pixel indices stay the same, so frames show the
         ' new colors at those indices.
         For i = 0 To mintFrameCount - 1
@@ -967,8 +970,11 @@ Public Class AnmFile
         bmp.Palette = mpalPalette
         bdt = bmp.LockBits(New Rectangle(0, 0, width, height), _
             ImageLockMode.WriteOnly, PixelFormat.Format8bppIndexed)
-        Runtime.InteropServices.Marshal.Copy(imgarr, 0, bdt.Scan0, _
-            bitmapSize)
+        ' Each row goes to the row length that LockBits reports.
+        For i = 0 To height - 1
+            Runtime.InteropServices.Marshal.Copy(imgarr, i * width, _
+                bdt.Scan0 + i * bdt.Stride, width)
+        Next i
         bmp.UnlockBits(bdt)
         Return bmp
     End Function
@@ -1004,8 +1010,11 @@ Public Class AnmFile
         bdt = bitmap.LockBits( _
             New Rectangle(0, 0, bitmap.Width, bitmap.Height), _
             ImageLockMode.ReadWrite, PixelFormat.Format8bppIndexed)
-        Runtime.InteropServices.Marshal.Copy(bdt.Scan0, imgarr, 0, _
-            imgarr.Length)
+        ' Rows are read at the row length that LockBits reports into rows of width bytes.
+        For j = 0 To bitmap.Height - 1
+            Runtime.InteropServices.Marshal.Copy(bdt.Scan0 + j * bdt.Stride, _
+                imgarr, j * width, bitmap.Width)
+        Next j
         bitmap.UnlockBits(bdt)
         If compressed Then
             Dim dataBlock As New List(Of Byte)
@@ -1050,8 +1059,9 @@ Public Class AnmFile
                         Next k
                     End If
                     ' A row equal to the last written literal extends the run instead of being
-                    ' written.
-                    If j > 0 AndAlso _
+                    ' written. A run holds at most 511 rows, so a row past that starts a new
+                    ' literal.
+                    If j > 0 AndAlso currMatch < 511 AndAlso _
                         currEncodeArr(0) = lastEncodeArr(0) AndAlso _
                         currEncodeArr(1) = lastEncodeArr(1) AndAlso _
                         currEncodeArr(2) = lastEncodeArr(2) AndAlso _
@@ -1059,7 +1069,7 @@ Public Class AnmFile
                     Then
                         ' The run is closed on the last row of the strip so it never crosses into
                         ' the next strip, as the decoder requires.
-                        If j < height - 1 AndAlso currMatch < 511 Then
+                        If j < height - 1 Then
                             matchSameColor = True
                         Else
                             matchSameColor = False
@@ -1152,9 +1162,9 @@ Public Class AnmFile
                 Return CloneBitmap(original)
             End If
         End If
-        ' Destination rows are counted with an even length. Width 5 gives stride 6, so size = 6 *
-        ' height bytes.
-        stride = original.Width + (original.Width Mod 2)
+        ' arrbmp holds the rows back to back, width bytes each. They are copied to the rows of the
+        ' destination at the row length that LockBits reports.
+        stride = original.Width
         size = stride * original.Height
         ndx = size * 4
         arrfmt = New Byte(0 To ndx - 1) {}
@@ -1187,10 +1197,6 @@ Public Class AnmFile
                     pos += 4
                     idx += 1
                 Next j
-                ' The padding byte of odd-width rows is skipped so idx stays on the even stride.
-                If original.Width Mod 2 > 0 Then
-                    idx += 1
-                End If
             Next i
         Catch ex As IndexOutOfRangeException
 
@@ -1201,8 +1207,10 @@ Public Class AnmFile
         bmpDest.Palette = mpalPalette
         bdt = bmpDest.LockBits(area, _
             ImageLockMode.WriteOnly, PixelFormat.Format8bppIndexed)
-        Runtime.InteropServices.Marshal.Copy( _
-            arrbmp, 0, bdt.Scan0, size)
+        For i = 0 To original.Height - 1
+            Runtime.InteropServices.Marshal.Copy( _
+                arrbmp, i * stride, bdt.Scan0 + i * bdt.Stride, stride)
+        Next i
         bmpDest.UnlockBits(bdt)
         Return bmpDest
     End Function
@@ -1329,7 +1337,7 @@ Public Class AnmFile
             tmp1 = tmp2(n)
             count1 = count2(n)
             For m = n + 1 To palSuggest.Count - 1
-                If count1 > count2(m) Then
+                If count1 < count2(m) Then
                     count1 = count2(m)
                     tmp1 = tmp2(m)
                     len = count1

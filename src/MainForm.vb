@@ -470,11 +470,12 @@ Public Class MainForm
         ' a converted one.
         objComposedImage = New Bitmap(intWidth, intHeight, Imaging.PixelFormat.Format8bppIndexed)
         objComposedImage.Palette = mobjAnmFile.GetPalette
+        objTargetData = objComposedImage.LockBits(New Rectangle(0, 0, intWidth, intHeight), Imaging.ImageLockMode.WriteOnly, Imaging.PixelFormat.Format8bppIndexed)
 
         '-- Fill with the transparent color.
-        ReDim bytTarget((intWidth + intWidth Mod 2) * intHeight - 1)
-        ' Each row in this buffer takes the width rounded up to even. Width 5 and height 3 give 6
-        ' * 3 = 18 bytes.
+        ReDim bytTarget(objTargetData.Stride * intHeight - 1)
+        ' Each row in this buffer takes the row length that LockBits reports, as do the frames'
+        ' rows below.
         For intIndex As Integer = 0 To bytTarget.Length - 1
             ' Index 12 is the value the layering below skips, so the unused area reads as that
             ' colour.
@@ -492,15 +493,13 @@ Public Class MainForm
             Next
             If intFrameIndex >= 0 Then
                 objFrameImage = mobjAnmFile.FrameImage(intFrameIndex)
-                ' Same row layout as the target buffer: a 5-wide, 4-high frame takes 6 * 4 = 24
-                ' bytes.
-                ReDim bytSource((objFrameImage.Width + objFrameImage.Width Mod 2) * objFrameImage.Height - 1)
                 objSourceData = objFrameImage.LockBits(New Rectangle(0, 0, objFrameImage.Width, objFrameImage.Height), Imaging.ImageLockMode.ReadOnly, Imaging.PixelFormat.Format8bppIndexed)
+                ReDim bytSource(objSourceData.Stride * objFrameImage.Height - 1)
                 Marshal.Copy(objSourceData.Scan0, bytSource, 0, bytSource.Length)
                 objFrameImage.UnlockBits(objSourceData)
 
                 intSourceIndex = 0
-                intTargetIndex = mobjAnmFile.FrameVerticalOffset(intFrameIndex) * objComposedImage.Width + mobjAnmFile.FrameHorizontalOffset(intFrameIndex)
+                intTargetIndex = mobjAnmFile.FrameVerticalOffset(intFrameIndex) * objTargetData.Stride + mobjAnmFile.FrameHorizontalOffset(intFrameIndex)
                 For intY As Integer = 0 To objFrameImage.Height - 1
                     For intX As Integer = 0 To objFrameImage.Width - 1
                         ' The first checked frame is copied whole. Later frames skip index 12, so
@@ -511,23 +510,15 @@ Public Class MainForm
                         intSourceIndex += 1
                         intTargetIndex += 1
                     Next
-                    ' Moves to the same column on the next target row. With a composed width of 7
-                    ' and a frame width of 4, that is 3 bytes plus 1 byte of padding for the odd
-                    ' width.
-                    intTargetIndex += (intWidth - objFrameImage.Width)
-                    If intWidth Mod 2 > 0 Then
-                        intTargetIndex += 1
-                    End If
-                    ' Skips the padding byte that ends each odd-width source row.
-                    If objFrameImage.Width Mod 2 > 0 Then
-                        intSourceIndex += 1
-                    End If
+                    ' Moves to the same column on the next target row, and skips the padding
+                    ' that ends each source row.
+                    intTargetIndex += (objTargetData.Stride - objFrameImage.Width)
+                    intSourceIndex += (objSourceData.Stride - objFrameImage.Width)
                 Next
             End If
         Next
 
         ' The whole buffer is written at once instead of pixel by pixel through GDI+.
-        objTargetData = objComposedImage.LockBits(New Rectangle(0, 0, intWidth, intHeight), Imaging.ImageLockMode.WriteOnly, Imaging.PixelFormat.Format8bppIndexed)
         Marshal.Copy(bytTarget, 0, objTargetData.Scan0, bytTarget.Length)
         objComposedImage.UnlockBits(objTargetData)
 
