@@ -1,18 +1,75 @@
+Imports System.IO
+
 Public Class MainFormTests
     Implements IDisposable
 
-    Private ReadOnly mfrmMain As MainForm = StartMainForm()
+    Private Const PRODUCT_NAME As String = "Sogna ANM Editor"
+    Private ReadOnly mstrFolder As String = EmptyTestFolder()
+    Private mfrmMain As MainForm = StartMainForm(mstrFolder)
 
     Public Sub Dispose() Implements IDisposable.Dispose
         CloseForms()
     End Sub
+
+    Private Function InFolder(ByVal strName As String) As String
+        Return Path.Combine(mstrFolder, strName)
+    End Function
+
+    ''' <summary>
+    ''' Saves a PNG image of the given size whose pixels have colours of their own.
+    ''' </summary>
+    Private Function SaveImage(ByVal strName As String, ByVal intWidth As Integer, ByVal intHeight As Integer) As Bitmap
+        Return SaveImage(strName, AnmFileTests.MakeImage(intWidth, intHeight, Function(x, y) Color.FromArgb(30 + 20 * x, 40 + 20 * y, 100)))
+    End Function
+
+    Private Function SaveImage(ByVal strName As String, ByVal bmpImage As Bitmap) As Bitmap
+        bmpImage.Save(InFolder(strName), Imaging.ImageFormat.Png)
+        Return bmpImage
+    End Function
+
+    ''' <summary>
+    ''' A part of an image, whose colours are all in the palette that the image gives a file.
+    ''' </summary>
+    Private Shared Function Cut(ByVal bmpImage As Bitmap, ByVal intLeft As Integer, ByVal intTop As Integer, ByVal intWidth As Integer, ByVal intHeight As Integer) As Bitmap
+        Return bmpImage.Clone(New Rectangle(intLeft, intTop, intWidth, intHeight), bmpImage.PixelFormat)
+    End Function
+
+    ''' <summary>
+    ''' Saves an .anm file with one frame for each image.
+    ''' </summary>
+    Private Sub SaveAnm(ByVal strName As String, ByVal ParamArray bmpFrames() As Bitmap)
+        Dim anmFile As New AnmFile()
+        For Each bmpFrame As Bitmap In bmpFrames
+            anmFile.Add(bmpFrame)
+        Next
+        anmFile.SaveFile(InFolder(strName))
+    End Sub
+
+    Private Function OpenAnm(ByVal strName As String) As AnmFile
+        Dim anmFile As New AnmFile()
+        anmFile.OpenFile(InFolder(strName))
+        Return anmFile
+    End Function
+
+    Private Function FrameNames() As String()
+        Return mfrmMain.lstFrames.Items.Cast(Of Object)().Select(Function(obj) obj.ToString()).ToArray()
+    End Function
+
+    Private Function FrameWidths() As String()
+        Dim strWidths As New List(Of String)
+        For intIndex As Integer = 0 To mfrmMain.lstFrames.Items.Count - 1
+            mfrmMain.lstFrames.SelectedIndex = intIndex
+            strWidths.Add(mfrmMain.txtFrameWidth.Text)
+        Next
+        Return strWidths.ToArray()
+    End Function
 
     <Fact>
     Public Sub StartShowsMainWindow()
         Dim strFilter() As String
 
         Assert.True(mfrmMain.Visible)
-        Assert.Equal("Sogna ANM Editor", mfrmMain.Text)
+        Assert.Equal(PRODUCT_NAME, mfrmMain.Text)
         Assert.Equal({"&File", "F&rame", "&Palette"}, mfrmMain.mnsMenu.Items.Cast(Of ToolStripItem)().Select(Function(mni) mni.Text))
         Assert.False(mfrmMain.mniPalette.Enabled)
         For Each dlg As FileDialog In {mfrmMain.ofdOpenAnm, mfrmMain.ofdOpenFrame, mfrmMain.sfdSaveFrame, mfrmMain.sfdSaveAllFrames}
@@ -21,6 +78,283 @@ Public Class MainFormTests
             Assert.Equal({"*.bmp", "*.gif", "*.jpg;*.jpeg;*.jpe;*.jfif", "*.png", "*.anm", "*.tif;*.tiff"}, {strFilter(3), strFilter(5), strFilter(7), strFilter(9), strFilter(11), strFilter(13)})
         Next
         Assert.Equal("*.anm", mfrmMain.ofdOpenAnm.Filter.Split("|"c)(mfrmMain.ofdOpenAnm.FilterIndex * 2 - 1))
+    End Sub
+
+    <Fact>
+    Public Sub NewMakesAFileFromAnImageOrAnAnm()
+        Dim bmpWalk As Bitmap = SaveImage("walk.png", 5, 3)
+        Dim anmRun As AnmFile
+
+        Click(mfrmMain.mniFileNew, InFolder("walk.png"))
+        Assert.Equal(PRODUCT_NAME & " - walk", mfrmMain.Text)
+        Assert.Equal({"walk"}, FrameNames())
+        Assert.Equal({"5", "3", "Yes"}, {mfrmMain.txtWidth.Text, mfrmMain.txtHeight.Text, mfrmMain.cboCompressed.Text})
+        Assert.True(mfrmMain.mniPalette.Enabled)
+        AnmFileTests.AssertPixels(bmpWalk, mfrmMain.picImage.Image)
+
+        anmRun = New AnmFile(SaveImage("a.png", 6, 2))
+        anmRun.Add(SaveImage("b.png", 4, 7))
+        anmRun.Compressed = False
+        anmRun.SaveFile(InFolder("run.anm"))
+        Click(mfrmMain.mniFileNew, InFolder("run.anm"))
+        Assert.Equal(PRODUCT_NAME & " - run", mfrmMain.Text)
+        Assert.Equal({"run (001)", "run (002)"}, FrameNames())
+        Assert.Equal({"6", "7", "No"}, {mfrmMain.txtWidth.Text, mfrmMain.txtHeight.Text, mfrmMain.cboCompressed.Text})
+    End Sub
+
+    <Fact>
+    Public Sub OpenListsTheFramesOfAFile()
+        SaveAnm("walk.anm", SaveImage("a.png", 4, 4), SaveImage("b.png", 4, 4), SaveImage("c.png", 3, 2))
+        SaveAnm("stand.anm", SaveImage("d.png", 2, 2))
+
+        Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
+        Assert.Equal(PRODUCT_NAME & " - walk", mfrmMain.Text)
+        Assert.Equal({"walk (001)", "walk (002)", "walk (003)"}, FrameNames())
+        Assert.Equal({"4", "4", "Yes"}, {mfrmMain.txtWidth.Text, mfrmMain.txtHeight.Text, mfrmMain.cboCompressed.Text})
+
+        Click(mfrmMain.mniFileOpen, InFolder("stand.anm"))
+        Assert.Equal(PRODUCT_NAME & " - stand", mfrmMain.Text)
+        Assert.Equal({"stand"}, FrameNames())
+    End Sub
+
+    <Fact>
+    Public Sub OpenOfABadFileLeavesAnEmptyEditor()
+        Dim lstMessages As List(Of String)
+
+        SaveAnm("walk.anm", SaveImage("a.png", 4, 4))
+        File.WriteAllBytes(InFolder("bad.anm"), New Byte(800) {})
+        Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
+
+        lstMessages = Click(mfrmMain.mniFileOpen, InFolder("bad.anm"), "OK")
+        Assert.StartsWith("Invalid ANM Format:", Assert.Single(lstMessages))
+        Assert.Equal(PRODUCT_NAME, mfrmMain.Text)
+        Assert.Empty(FrameNames())
+        Assert.False(mfrmMain.grpAnm.Visible)
+        Assert.False(mfrmMain.mniPalette.Enabled)
+
+        File.WriteAllText(InFolder("text.png"), "no image")
+        lstMessages = Click(mfrmMain.mniFrameAdd, InFolder("text.png"), "OK")
+        Assert.StartsWith("Invalid File:", Assert.Single(lstMessages))
+        Assert.Empty(FrameNames())
+    End Sub
+
+    <Fact>
+    Public Sub SaveAndSaveAsWriteTheFile()
+        SaveImage("a.png", 4, 4)
+        SaveImage("b.png", 2, 3)
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+        Assert.Equal(PRODUCT_NAME & " - a*", mfrmMain.Text)
+
+        Click(mfrmMain.mniFileSaveAs, InFolder("out.anm"))
+        Assert.Equal(PRODUCT_NAME & " - out", mfrmMain.Text)
+        Assert.Equal(2, OpenAnm("out.anm").FrameCount)
+
+        Click(mfrmMain.mniFrameRemove)
+        Assert.Equal(PRODUCT_NAME & " - out*", mfrmMain.Text)
+        Click(mfrmMain.mniFileSave)
+        Assert.Equal(PRODUCT_NAME & " - out", mfrmMain.Text)
+        Assert.Equal(1, OpenAnm("out.anm").FrameCount)
+        Assert.Equal(3, OpenAnm("out.anm").FrameHeight(0))
+    End Sub
+
+    <Fact>
+    Public Sub ExitWithUnsavedChangesAsksFirst()
+        SaveImage("a.png", 4, 4)
+        SaveImage("b.png", 2, 2)
+        For Each strAnswer As String In {"Cancel", "Yes", "No"}
+            Click(mfrmMain.mniFileNew, InFolder("a.png"))
+            Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+            If strAnswer = "Yes" Then
+                Assert.StartsWith("The current ANM file has changed.", Assert.Single(Click(mfrmMain.mniFileExit, strAnswer, InFolder("kept.anm"))))
+            Else
+                '-- Closing the window.
+                Assert.Single(Answer(AddressOf mfrmMain.Close, strAnswer))
+            End If
+            Assert.Equal(strAnswer = "Cancel", mfrmMain.Visible)
+            If strAnswer <> "Cancel" Then
+                mfrmMain = StartMainForm(mstrFolder)
+            End If
+        Next
+        Assert.Equal(2, OpenAnm("kept.anm").FrameCount)
+        Assert.Equal({"a.png", "b.png", "kept.anm"}, Directory.GetFiles(mstrFolder).Select(AddressOf Path.GetFileName).OrderBy(Function(str) str))
+    End Sub
+
+    <Fact>
+    Public Sub FrameSaveAsWritesTheFrameOrTheCheckedFramesLayered()
+        Dim bmpA As Bitmap = SaveImage("a.png", 4, 3)
+        Dim bmpB As Bitmap = SaveImage("b.png", Cut(bmpA, 1, 1, 2, 2))
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+
+        '-- The selected frame, by the file type picked.
+        Click(mfrmMain.mniFrameSaveAs, InFolder("frame") & "|2")
+        Using bmpSaved As New Bitmap(InFolder("frame.bmp"))
+            Assert.Equal(Imaging.ImageFormat.Bmp.Guid, bmpSaved.RawFormat.Guid)
+            AnmFileTests.AssertPixels(bmpA, bmpSaved)
+        End Using
+
+        '-- The checked frames layered, by the extension typed.
+        mfrmMain.lstFrames.SetItemChecked(0, True)
+        mfrmMain.lstFrames.SetItemChecked(1, True)
+        mfrmMain.optShowAllCheckedImages.Checked = True
+        Click(mfrmMain.mniFrameSaveAs, InFolder("both.gif") & "|1")
+        Using bmpSaved As New Bitmap(InFolder("both.gif"))
+            Assert.Equal(Imaging.ImageFormat.Gif.Guid, bmpSaved.RawFormat.Guid)
+            Assert.Equal(New Size(4, 3), bmpSaved.Size)
+            AnmFileTests.AssertPixels(bmpB, bmpSaved)
+            Assert.Equal(bmpA.GetPixel(3, 2).ToArgb(), bmpSaved.GetPixel(3, 2).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FrameSaveAllWritesNumberedFiles()
+        Dim anmWalk As AnmFile
+
+        SaveAnm("walk.anm", SaveImage("a.png", 4, 3), SaveImage("b.png", 2, 2), SaveImage("c.png", 3, 5))
+        anmWalk = OpenAnm("walk.anm")
+        Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
+        Click(mfrmMain.mniFrameSaveAll, InFolder("walk"))
+        For intIndex As Integer = 0 To 2
+            Using bmpSaved As New Bitmap(InFolder(String.Format("walk({0:000}).png", intIndex + 1)))
+                Assert.Equal(Imaging.ImageFormat.Png.Guid, bmpSaved.RawFormat.Guid)
+                AnmFileTests.AssertPixels(anmWalk.FrameImage(intIndex), bmpSaved)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AddInsertAndReplaceFrames()
+        SaveImage("a.png", 4, 4)
+        SaveImage("b.png", 3, 2)
+        SaveImage("d.png", 5, 1)
+        SaveAnm("c.anm", SaveImage("c1.png", 8, 2), SaveImage("c2.png", 12, 3))
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+
+        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+        mfrmMain.lstFrames.SelectedIndex = 1
+        Click(mfrmMain.mniFrameInsert, InFolder("c.anm"))
+        mfrmMain.lstFrames.SelectedIndex = 0
+        Click(mfrmMain.mniFrameReplace, InFolder("d.png"))
+
+        Assert.Equal({"d", "c (001)", "c (002)", "b"}, FrameNames())
+        Assert.Equal({"5", "8", "12", "3"}, FrameWidths())
+        Assert.Equal({"12", "3"}, {mfrmMain.txtWidth.Text, mfrmMain.txtHeight.Text})
+    End Sub
+
+    <Fact>
+    Public Sub RemoveAndMoveFrames()
+        SaveAnm("walk.anm", SaveImage("a.png", 4, 1), SaveImage("b.png", 8, 1), SaveImage("c.png", 12, 1))
+        Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
+
+        mfrmMain.lstFrames.SelectedIndex = 2
+        Click(mfrmMain.mniFrameMoveUp)
+        Assert.Equal(1, mfrmMain.lstFrames.SelectedIndex)
+        mfrmMain.lstFrames.SelectedIndex = 0
+        Click(mfrmMain.mniFrameMoveDown)
+        Assert.Equal({"walk (003)", "walk (001)", "walk (002)"}, FrameNames())
+        Click(mfrmMain.mniFrameRemove)
+        Assert.Equal({"walk (003)", "walk (002)"}, FrameNames())
+        Assert.Equal({"12", "8"}, FrameWidths())
+        Assert.Equal(PRODUCT_NAME & " - walk*", mfrmMain.Text)
+
+        mfrmMain.lstFrames.SelectedIndex = 0
+        Assert.Equal({"Can't move the first frame any higher."}, Click(mfrmMain.mniFrameMoveUp, "OK"))
+        Assert.Equal({"walk (003)", "walk (002)"}, FrameNames())
+    End Sub
+
+    <Fact>
+    Public Sub PreviewShowsTheSelectedFrameOrTheCheckedFramesLayered()
+        Dim bmpA As Bitmap = AnmFileTests.MakeImage(5, 4, Function(x, y) Color.FromArgb(30 + 20 * x, 40 + 20 * y, 100))
+        Dim bmpB As Bitmap = Cut(bmpA, 1, 0, 3, 3)
+        Dim bmpPreview As Bitmap
+
+        bmpA.SetPixel(0, 3, Color.Transparent)
+        bmpB.SetPixel(0, 0, Color.Transparent)
+        SaveImage("a.png", bmpA)
+        SaveImage("b.png", bmpB)
+
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+
+        '-- The selected frame alone.
+        mfrmMain.lstFrames.SelectedIndex = 1
+        bmpPreview = CType(mfrmMain.picImage.Image, Bitmap)
+        Assert.Equal(New Size(3, 3), bmpPreview.Size)
+        Assert.Equal(bmpB.GetPixel(2, 1).ToArgb(), bmpPreview.GetPixel(2, 1).ToArgb())
+
+        '-- The checked frames at their offsets, in the order they were checked.
+        mfrmMain.updFrameLeft.Value = 2
+        mfrmMain.updFrameTop.Value = 1
+        mfrmMain.lstFrames.SetItemChecked(0, True)
+        mfrmMain.lstFrames.SetItemChecked(1, True)
+        Assert.Equal({"a  [1]", "b  [2]"}, FrameNames())
+        mfrmMain.optShowAllCheckedImages.Checked = True
+        bmpPreview = CType(mfrmMain.picImage.Image, Bitmap)
+        Assert.Equal(New Size(5, 4), bmpPreview.Size)
+        Assert.Equal(bmpA.GetPixel(2, 1).ToArgb(), bmpPreview.GetPixel(2, 1).ToArgb())
+        Assert.Equal(bmpB.GetPixel(1, 2).ToArgb(), bmpPreview.GetPixel(3, 3).ToArgb())
+        Assert.Equal(bmpA.GetPixel(1, 0).ToArgb(), bmpPreview.GetPixel(1, 0).ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub OffsetsPlaceTheSelectedFrame()
+        SaveImage("a.png", 8, 6)
+        SaveImage("b.png", 4, 2)
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+
+        mfrmMain.lstFrames.SelectedIndex = 1
+        Assert.Equal({4D, 4D}, {mfrmMain.updFrameLeft.Maximum, mfrmMain.updFrameTop.Maximum})
+        mfrmMain.updFrameLeft.Value = 3
+        mfrmMain.updFrameTop.Value = 2
+        Click(mfrmMain.mniFileSaveAs, InFolder("moved.anm"))
+
+        Assert.Equal({0, 0, 3, 2}, {OpenAnm("moved.anm").FrameHorizontalOffset(0), OpenAnm("moved.anm").FrameVerticalOffset(0), OpenAnm("moved.anm").FrameHorizontalOffset(1), OpenAnm("moved.anm").FrameVerticalOffset(1)})
+    End Sub
+
+    <Fact>
+    Public Sub CompressedDecidesHowTheFileIsSaved()
+        SaveImage("a.png", 5, 3)
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+
+        mfrmMain.cboCompressed.SelectedIndex = 1
+        Assert.Equal(PRODUCT_NAME & " - a*", mfrmMain.Text)
+        Click(mfrmMain.mniFileSaveAs, InFolder("plain.anm"))
+        Assert.Equal(128, File.ReadAllBytes(InFolder("plain.anm"))(771))
+        Assert.Equal(772 + 4 + 8 + 15, New FileInfo(InFolder("plain.anm")).Length)
+        Assert.Equal({False, True}, {OpenAnm("plain.anm").Compressed, OpenAnm("plain.anm").FrameWidth(0) = 5})
+
+        mfrmMain.cboCompressed.SelectedIndex = 0
+        Click(mfrmMain.mniFileSave)
+        Assert.Equal(0, File.ReadAllBytes(InFolder("plain.anm"))(771))
+        Assert.Equal({True, True}, {OpenAnm("plain.anm").Compressed, OpenAnm("plain.anm").FrameWidth(0) = 8})
+    End Sub
+
+    <Fact>
+    Public Sub PaletteEditorRecoloursTheFrames()
+        Dim bmpA As Bitmap = SaveImage("a.png", 2, 1)
+        Dim frmPalette As EditPaletteForm
+        Dim pnlCell As Panel
+
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+        Click(mfrmMain.mniPalette)
+        frmPalette = AnmEditor.My.MyProject.Forms.EditPaletteForm
+        Assert.True(frmPalette.Visible)
+        Assert.False(mfrmMain.mniPalette.Enabled)
+        Assert.Equal(256, frmPalette.Controls.OfType(Of Panel)().Count())
+        pnlCell = frmPalette.Controls.OfType(Of Panel)().Single(Function(pnl) frmPalette.tipColorValue.GetToolTip(pnl) = "#1E2864  (R: 30, G: 40, B: 100)")
+
+        Assert.Empty(Answer(Sub() ClickControl(pnlCell), Color.FromArgb(10, 200, 20)))
+        Assert.Equal("#0AC814  (R: 10, G: 200, B: 20)", frmPalette.tipColorValue.GetToolTip(pnlCell))
+        Assert.Equal(PRODUCT_NAME & " - a*", mfrmMain.Text)
+        Assert.Equal(Color.FromArgb(10, 200, 20).ToArgb(), CType(mfrmMain.picImage.Image, Bitmap).GetPixel(0, 0).ToArgb())
+        Assert.Equal(bmpA.GetPixel(1, 0).ToArgb(), CType(mfrmMain.picImage.Image, Bitmap).GetPixel(1, 0).ToArgb())
+
+        For Each intEntry As Integer In {10, 11, 12}
+            pnlCell = frmPalette.Controls.OfType(Of Panel)().Single(Function(pnl) CInt(pnl.Tag) = intEntry)
+            Assert.EndsWith("palette entry can not be changed.", Assert.Single(Answer(Sub() ClickControl(pnlCell), "OK")))
+        Next
     End Sub
 
 End Class
