@@ -19,7 +19,11 @@ Public Class MainFormTests
     ''' Saves a PNG image of the given size whose pixels have colours of their own.
     ''' </summary>
     Private Function SaveImage(ByVal strName As String, ByVal intWidth As Integer, ByVal intHeight As Integer) As Bitmap
-        Return SaveImage(strName, AnmFileTests.MakeImage(intWidth, intHeight, Function(x, y) Color.FromArgb(30 + 20 * x, 40 + 20 * y, 100)))
+        Return SaveImage(strName, Pattern(intWidth, intHeight))
+    End Function
+
+    Private Shared Function Pattern(ByVal intWidth As Integer, ByVal intHeight As Integer) As Bitmap
+        Return AnmFileTests.MakeImage(intWidth, intHeight, Function(x, y) Color.FromArgb(30 + 20 * x, 40 + 20 * y, 100))
     End Function
 
     Private Function SaveImage(ByVal strName As String, ByVal bmpImage As Bitmap) As Bitmap
@@ -43,6 +47,16 @@ Public Class MainFormTests
             anmFile.Add(bmpFrame)
         Next
         anmFile.SaveFile(InFolder(strName))
+    End Sub
+
+    ''' <summary>
+    ''' File > New from the first image, then Frame > Add of the second.
+    ''' </summary>
+    Private Sub NewAndAdd(ByVal bmpA As Bitmap, ByVal bmpB As Bitmap)
+        SaveImage("a.png", bmpA)
+        SaveImage("b.png", bmpB)
+        Click(mfrmMain.mniFileNew, InFolder("a.png"))
+        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
     End Sub
 
     Private Function OpenAnm(ByVal strName As String) As AnmFile
@@ -92,8 +106,8 @@ Public Class MainFormTests
         Assert.True(mfrmMain.mniPalette.Enabled)
         AnmFileTests.AssertPixels(bmpWalk, mfrmMain.picImage.Image)
 
-        anmRun = New AnmFile(SaveImage("a.png", 6, 2))
-        anmRun.Add(SaveImage("b.png", 4, 7))
+        anmRun = New AnmFile(Pattern(6, 2))
+        anmRun.Add(Pattern(4, 7))
         anmRun.Compressed = False
         anmRun.SaveFile(InFolder("run.anm"))
         Click(mfrmMain.mniFileNew, InFolder("run.anm"))
@@ -104,8 +118,8 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub OpenListsTheFramesOfAFile()
-        SaveAnm("walk.anm", SaveImage("a.png", 4, 4), SaveImage("b.png", 4, 4), SaveImage("c.png", 3, 2))
-        SaveAnm("stand.anm", SaveImage("d.png", 2, 2))
+        SaveAnm("walk.anm", Pattern(4, 4), Pattern(4, 4), Pattern(3, 2))
+        SaveAnm("stand.anm", Pattern(2, 2))
 
         Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
         Assert.Equal(PRODUCT_NAME & " - walk", mfrmMain.Text)
@@ -121,7 +135,7 @@ Public Class MainFormTests
     Public Sub OpenOfABadFileLeavesAnEmptyEditor()
         Dim lstMessages As List(Of String)
 
-        SaveAnm("walk.anm", SaveImage("a.png", 4, 4))
+        SaveAnm("walk.anm", Pattern(4, 4))
         File.WriteAllBytes(InFolder("bad.anm"), New Byte(800) {})
         Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
 
@@ -140,10 +154,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub SaveAndSaveAsWriteTheFile()
-        SaveImage("a.png", 4, 4)
-        SaveImage("b.png", 2, 3)
-        Click(mfrmMain.mniFileNew, InFolder("a.png"))
-        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+        NewAndAdd(Pattern(4, 4), Pattern(2, 3))
         Assert.Equal(PRODUCT_NAME & " - a*", mfrmMain.Text)
 
         Click(mfrmMain.mniFileSaveAs, InFolder("out.anm"))
@@ -160,11 +171,8 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub ExitWithUnsavedChangesAsksFirst()
-        SaveImage("a.png", 4, 4)
-        SaveImage("b.png", 2, 2)
         For Each strAnswer As String In {"Cancel", "Yes", "No"}
-            Click(mfrmMain.mniFileNew, InFolder("a.png"))
-            Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+            NewAndAdd(Pattern(4, 4), Pattern(2, 2))
             If strAnswer = "Yes" Then
                 Assert.StartsWith("The current ANM file has changed.", Assert.Single(Click(mfrmMain.mniFileExit, strAnswer, InFolder("kept.anm"))))
             Else
@@ -182,10 +190,10 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub FrameSaveAsWritesTheFrameOrTheCheckedFramesLayered()
-        Dim bmpA As Bitmap = SaveImage("a.png", 4, 3)
-        Dim bmpB As Bitmap = SaveImage("b.png", Cut(bmpA, 1, 1, 2, 2))
-        Click(mfrmMain.mniFileNew, InFolder("a.png"))
-        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+        Dim bmpA As Bitmap = Pattern(4, 3)
+        Dim bmpB As Bitmap = Cut(bmpA, 1, 1, 2, 2)
+
+        NewAndAdd(bmpA, bmpB)
 
         '-- The selected frame, by the file type picked.
         Click(mfrmMain.mniFrameSaveAs, InFolder("frame") & "|2")
@@ -211,7 +219,7 @@ Public Class MainFormTests
     Public Sub FrameSaveAllWritesNumberedFiles()
         Dim anmWalk As AnmFile
 
-        SaveAnm("walk.anm", SaveImage("a.png", 4, 3), SaveImage("b.png", 2, 2), SaveImage("c.png", 3, 5))
+        SaveAnm("walk.anm", Pattern(4, 3), Pattern(2, 2), Pattern(3, 5))
         anmWalk = OpenAnm("walk.anm")
         Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
         Click(mfrmMain.mniFrameSaveAll, InFolder("walk"))
@@ -228,7 +236,7 @@ Public Class MainFormTests
         SaveImage("a.png", 4, 4)
         SaveImage("b.png", 3, 2)
         SaveImage("d.png", 5, 1)
-        SaveAnm("c.anm", SaveImage("c1.png", 8, 2), SaveImage("c2.png", 12, 3))
+        SaveAnm("c.anm", Pattern(8, 2), Pattern(12, 3))
         Click(mfrmMain.mniFileNew, InFolder("a.png"))
 
         Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
@@ -244,7 +252,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub RemoveAndMoveFrames()
-        SaveAnm("walk.anm", SaveImage("a.png", 4, 1), SaveImage("b.png", 8, 1), SaveImage("c.png", 12, 1))
+        SaveAnm("walk.anm", Pattern(4, 1), Pattern(8, 1), Pattern(12, 1))
         Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
 
         mfrmMain.lstFrames.SelectedIndex = 2
@@ -265,17 +273,13 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub PreviewShowsTheSelectedFrameOrTheCheckedFramesLayered()
-        Dim bmpA As Bitmap = AnmFileTests.MakeImage(5, 4, Function(x, y) Color.FromArgb(30 + 20 * x, 40 + 20 * y, 100))
+        Dim bmpA As Bitmap = Pattern(5, 4)
         Dim bmpB As Bitmap = Cut(bmpA, 1, 0, 3, 3)
         Dim bmpPreview As Bitmap
 
         bmpA.SetPixel(0, 3, Color.Transparent)
         bmpB.SetPixel(0, 0, Color.Transparent)
-        SaveImage("a.png", bmpA)
-        SaveImage("b.png", bmpB)
-
-        Click(mfrmMain.mniFileNew, InFolder("a.png"))
-        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+        NewAndAdd(bmpA, bmpB)
 
         '-- The selected frame alone.
         mfrmMain.lstFrames.SelectedIndex = 1
@@ -299,10 +303,8 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub OffsetsPlaceTheSelectedFrame()
-        SaveImage("a.png", 8, 6)
-        SaveImage("b.png", 4, 2)
-        Click(mfrmMain.mniFileNew, InFolder("a.png"))
-        Click(mfrmMain.mniFrameAdd, InFolder("b.png"))
+        NewAndAdd(Pattern(8, 6), Pattern(4, 2))
+
 
         mfrmMain.lstFrames.SelectedIndex = 1
         Assert.Equal({4D, 4D}, {mfrmMain.updFrameLeft.Maximum, mfrmMain.updFrameTop.Maximum})
