@@ -38,8 +38,8 @@ Public Class EditPaletteForm
                 ' Cells sit on a 16-column grid with a 24-pixel pitch and an 8-pixel margin; entry
                 ' 17 lands at (32, 32) and entry 255 at (368, 368), ending at 388 inside the
                 ' 396-pixel client area.
-                .Left = intCellIndex Mod 16 * 24 + 8
-                .Top = intCellIndex \ 16 * 24 + 8
+                .Left = (intCellIndex Mod 16) * 24 + 8
+                .Top = (intCellIndex \ 16) * 24 + 8
                 .Width = 20
                 .Height = 20
                 .Visible = True

@@ -664,16 +664,20 @@ Public Class MainForm
             Handles lstFrames.SelectedIndexChanged
         If lstFrames.SelectedIndex >= 0 Then
             '-- Show frame settins.
+            ' The stored offsets are read first: a lower Maximum can lower the Value still shown
+            ' and fire ValueChanged, which writes it into this frame until its own is set back.
+            Dim intLeft As Integer = mobjAnmFile.FrameHorizontalOffset(lstFrames.SelectedIndex)
+            Dim intTop As Integer = mobjAnmFile.FrameVerticalOffset(lstFrames.SelectedIndex)
             updFrameLeft.Maximum = mobjAnmFile.Width - mobjAnmFile.FrameWidth(lstFrames.SelectedIndex)
             ' Maximum is set first because NumericUpDown rejects a Value above it. The range keeps
             ' the frame inside the canvas: canvas 320 wide with a 64-wide frame allows 0 to 256.
             ' Setting Value fires ValueChanged, which writes the stored offset back unchanged.
-            updFrameLeft.Value = mobjAnmFile.FrameHorizontalOffset(lstFrames.SelectedIndex)
+            updFrameLeft.Value = intLeft
             ' Zero range means the frame fills the canvas in that direction, so the offset cannot
             ' move.
             updFrameLeft.ReadOnly = (updFrameLeft.Maximum = Decimal.Zero)
             updFrameTop.Maximum = mobjAnmFile.Height - mobjAnmFile.FrameHeight(lstFrames.SelectedIndex)
-            updFrameTop.Value = mobjAnmFile.FrameVerticalOffset(lstFrames.SelectedIndex)
+            updFrameTop.Value = intTop
             updFrameTop.ReadOnly = (updFrameTop.Maximum = Decimal.Zero)
             txtFrameWidth.Text = mobjAnmFile.FrameWidth(lstFrames.SelectedIndex).ToString(CultureInfo.CurrentUICulture)
             txtFrameHeight.Text = mobjAnmFile.FrameHeight(lstFrames.SelectedIndex).ToString(CultureInfo.CurrentUICulture)
@@ -763,7 +767,12 @@ Public Class MainForm
                 Me.Text = My.Application.Info.ProductName + " - " + strRawFileName
 
                 '-- Remember file name.
-                mstrLastFileName = strFileName
+                If strFileFormat.Equals(".ANM", StringComparison.OrdinalIgnoreCase) Then
+                    mstrLastFileName = strFileName
+                Else
+                    '-- Default to ANM file type.
+                    mstrLastFileName = strFileName.Substring(0, strFileName.Length - strFileFormat.Length) + ".anm"
+                End If
 
                 '-- File no longer has unsaved changes.
                 Call SetChanged(False)
@@ -1101,6 +1110,7 @@ Public Class MainForm
                         saveFile.Save(fileName, Imaging.ImageFormat.Tiff)
 
                     Case Else 'detect
+                        fileName = fileName + Path.GetExtension(sfdSaveAllFrames.FileName)
                         Select Case fileExtension
                             Case ".ANM"
                                 anmFile = New AnmFile(saveFile)
@@ -1122,7 +1132,7 @@ Public Class MainForm
                                 saveFile.Save(fileName, Imaging.ImageFormat.Tiff)
 
                             Case Else
-                                fileName = fileName + ".png"
+                                fileName = Path.ChangeExtension(fileName, ".png")
                                 saveFile.Save(fileName, Imaging.ImageFormat.Png)
                         End Select
                 End Select

@@ -118,6 +118,8 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub OpenListsTheFramesOfAFile()
+        Dim bytImage() As Byte
+
         SaveAnm("walk.anm", Pattern(4, 4), Pattern(4, 4), Pattern(3, 2))
         SaveAnm("stand.anm", Pattern(2, 2))
 
@@ -129,6 +131,14 @@ Public Class MainFormTests
         Click(mfrmMain.mniFileOpen, InFolder("stand.anm"))
         Assert.Equal(PRODUCT_NAME & " - stand", mfrmMain.Text)
         Assert.Equal({"stand"}, FrameNames())
+
+        '-- An image opened is saved as an .anm file beside it.
+        SaveImage("victim.png", 3, 2)
+        bytImage = File.ReadAllBytes(InFolder("victim.png"))
+        Click(mfrmMain.mniFileOpen, InFolder("victim.png"))
+        Click(mfrmMain.mniFileSave)
+        Assert.Equal(bytImage, File.ReadAllBytes(InFolder("victim.png")))
+        Assert.Equal(2, OpenAnm("victim.anm").FrameHeight(0))
     End Sub
 
     <Fact>
@@ -229,6 +239,15 @@ Public Class MainFormTests
                 AnmFileTests.AssertPixels(anmWalk.FrameImage(intIndex), bmpSaved)
             End Using
         Next
+
+        '-- "All Supported Files" saves by the extension typed, and keeps it.
+        Click(mfrmMain.mniFrameSaveAll, InFolder("all.bmp") & "|1")
+        For intIndex As Integer = 0 To 2
+            Using bmpSaved As New Bitmap(InFolder(String.Format("all({0:000}).bmp", intIndex + 1)))
+                Assert.Equal(Imaging.ImageFormat.Bmp.Guid, bmpSaved.RawFormat.Guid)
+                AnmFileTests.AssertPixels(anmWalk.FrameImage(intIndex), bmpSaved)
+            End Using
+        Next
     End Sub
 
     <Fact>
@@ -305,7 +324,6 @@ Public Class MainFormTests
     Public Sub OffsetsPlaceTheSelectedFrame()
         NewAndAdd(Pattern(8, 6), Pattern(4, 2))
 
-
         mfrmMain.lstFrames.SelectedIndex = 1
         Assert.Equal({4D, 4D}, {mfrmMain.updFrameLeft.Maximum, mfrmMain.updFrameTop.Maximum})
         mfrmMain.updFrameLeft.Value = 3
@@ -313,6 +331,15 @@ Public Class MainFormTests
         Click(mfrmMain.mniFileSaveAs, InFolder("moved.anm"))
 
         Assert.Equal({0, 0, 3, 2}, {OpenAnm("moved.anm").FrameHorizontalOffset(0), OpenAnm("moved.anm").FrameVerticalOffset(0), OpenAnm("moved.anm").FrameHorizontalOffset(1), OpenAnm("moved.anm").FrameVerticalOffset(1)})
+
+        '-- Selecting a frame with a smaller range leaves its offsets as they were.
+        SaveImage("c.png", 6, 5)
+        Click(mfrmMain.mniFrameAdd, InFolder("c.png"))
+        mfrmMain.lstFrames.SelectedIndex = 1
+        mfrmMain.lstFrames.SelectedIndex = 2
+        Assert.Equal({0D, 0D}, {mfrmMain.updFrameLeft.Value, mfrmMain.updFrameTop.Value})
+        Click(mfrmMain.mniFileSave)
+        Assert.Equal({3, 2, 0, 0}, {OpenAnm("moved.anm").FrameHorizontalOffset(1), OpenAnm("moved.anm").FrameVerticalOffset(1), OpenAnm("moved.anm").FrameHorizontalOffset(2), OpenAnm("moved.anm").FrameVerticalOffset(2)})
     End Sub
 
     <Fact>
@@ -345,6 +372,8 @@ Public Class MainFormTests
         Assert.True(frmPalette.Visible)
         Assert.False(mfrmMain.mniPalette.Enabled)
         Assert.Equal(256, frmPalette.Controls.OfType(Of Panel)().Count())
+        '-- Cells on a 16 x 16 grid.
+        Assert.Equal({New Point(8, 8), New Point(32, 32), New Point(368, 368)}, {0, 17, 255}.Select(Function(intEntry) frmPalette.Controls.OfType(Of Panel)().Single(Function(pnl) CInt(pnl.Tag) = intEntry).Location))
         pnlCell = frmPalette.Controls.OfType(Of Panel)().Single(Function(pnl) frmPalette.tipColorValue.GetToolTip(pnl) = "#1E2864  (R: 30, G: 40, B: 100)")
 
         Assert.Empty(Answer(Sub() ClickControl(pnlCell), Color.FromArgb(10, 200, 20)))
