@@ -233,20 +233,15 @@ Public Class MainFormTests
         anmWalk = OpenAnm("walk.anm")
         Click(mfrmMain.mniFileOpen, InFolder("walk.anm"))
         Click(mfrmMain.mniFrameSaveAll, InFolder("walk"))
-        For intIndex As Integer = 0 To 2
-            Using bmpSaved As New Bitmap(InFolder(String.Format("walk({0:000}).png", intIndex + 1)))
-                Assert.Equal(Imaging.ImageFormat.Png.Guid, bmpSaved.RawFormat.Guid)
-                AnmFileTests.AssertPixels(anmWalk.FrameImage(intIndex), bmpSaved)
-            End Using
-        Next
-
         '-- "All Supported Files" saves by the extension typed, and keeps it.
         Click(mfrmMain.mniFrameSaveAll, InFolder("all.bmp") & "|1")
-        For intIndex As Integer = 0 To 2
-            Using bmpSaved As New Bitmap(InFolder(String.Format("all({0:000}).bmp", intIndex + 1)))
-                Assert.Equal(Imaging.ImageFormat.Bmp.Guid, bmpSaved.RawFormat.Guid)
-                AnmFileTests.AssertPixels(anmWalk.FrameImage(intIndex), bmpSaved)
-            End Using
+        For Each tplSaved As Tuple(Of String, Imaging.ImageFormat) In {Tuple.Create("walk({0:000}).png", Imaging.ImageFormat.Png), Tuple.Create("all({0:000}).bmp", Imaging.ImageFormat.Bmp)}
+            For intIndex As Integer = 0 To 2
+                Using bmpSaved As New Bitmap(InFolder(String.Format(tplSaved.Item1, intIndex + 1)))
+                    Assert.Equal(tplSaved.Item2.Guid, bmpSaved.RawFormat.Guid)
+                    AnmFileTests.AssertPixels(anmWalk.FrameImage(intIndex), bmpSaved)
+                End Using
+            Next
         Next
     End Sub
 
