@@ -6,7 +6,7 @@ Imports System.Drawing.Imaging
 Public Class AnmFile
     ''' <summary>
     ''' 0 means not yet computed. Width and Height derive it from the frames, and every frame
-    ''' addition or removal resets it to 0.
+    ''' addition, removal, move or image change resets it to 0.
     ''' </summary>
     Private mintWidth As Integer
     Private mintHeight As Integer
@@ -119,6 +119,7 @@ Public Class AnmFile
                 Throw New ArgumentOutOfRangeException("value")
             End If
             mintFrameLeft(index) = value
+            mintWidth = 0
         End Set
     End Property
     ''' <summary>
@@ -145,6 +146,8 @@ Public Class AnmFile
             ' The frame is remapped onto this file's palette, and the caller keeps ownership of
             ' value.
             mbmpFrameImage(index) = EnforcePalette(value)
+            mintWidth = 0
+            mintHeight = 0
         End Set
     End Property
     ''' <summary>
@@ -171,6 +174,7 @@ Public Class AnmFile
                 Throw New ArgumentOutOfRangeException("value")
             End If
             mintFrameTop(index) = value
+            mintHeight = 0
         End Set
     End Property
     ''' <summary>
@@ -646,7 +650,7 @@ Public Class AnmFile
                 (flags <> 0 AndAlso CLng(w) * h <> frameSize(i1)) Then _
                 Throw New System.IO.IOException( _
                     "Invalid frame size.")
-            If fs.Position = frameOffset(i1) Then _
+            If fs.Position <> frameOffset(i1) + 8 Then _
                 Throw New System.IO.IOException( _
                     "Invalid frame offset: " & _
                     frameOffset(i1).ToString(Globalization. _

@@ -124,16 +124,6 @@ Public Class MainForm
                 mobjAnmFile.Clear()
             End If
 
-            '-- Remove old frame info if replacing an existing frame.
-            If replace Then
-                ' Removed from the file and both lists before the count is taken below, so the
-                ' difference in count covers only the frames inserted.
-                mobjAnmFile.Remove(index)
-
-                lstFrameNames.Items.RemoveAt(index)
-                lstFrames.Items.RemoveAt(index)
-            End If
-
             ' Count before the insert. It is compared with the count after it to find how many
             ' frames were added.
             intFrameCount = mobjAnmFile.FrameCount
@@ -141,14 +131,18 @@ Public Class MainForm
             strFileFormat = Path.GetExtension(strFileName)
 
             Try
+                ' A replaced frame leaves the file only once the new file has loaded, so a file
+                ' that fails to load keeps it.
                 If strFileFormat.Equals(".ANM", StringComparison.OrdinalIgnoreCase) Then
                     '-- Read frames from ANM file.
                     objAnmFile = New AnmFile
                     objAnmFile.OpenFile(strFileName)
+                    If replace Then mobjAnmFile.Remove(index)
                     mobjAnmFile.Insert(index, objAnmFile)
                 Else
                     '-- Read image to be added.
                     objBitmapImage = Image.FromFile(strFileName, True)
+                    If replace Then mobjAnmFile.Remove(index)
                     mobjAnmFile.Insert(index, objBitmapImage)
                 End If
             Catch objException As IOException
@@ -179,6 +173,17 @@ Public Class MainForm
                 ' One new frame takes the bare file name. Several take numbered names, so
                 ' "walk.anm" with three frames gives "walk (001)" to "walk (003)".
                 intDelta = mobjAnmFile.FrameCount - intFrameCount
+
+                '-- Remove old frame info if replacing an existing frame.
+                If replace Then
+                    ' The frame removed from the file counts among those inserted. Unchecking it
+                    ' first takes its name out of lstCheckedFrames.
+                    intDelta += 1
+                    lstFrames.SetItemChecked(index, False)
+                    lstFrameNames.Items.RemoveAt(index)
+                    lstFrames.Items.RemoveAt(index)
+                End If
+
                 If intDelta = 1 Then
                     '-- Add frame to list of frames.
                     lstFrameNames.Items.Insert(index, strRawFileName)
@@ -310,6 +315,7 @@ Public Class MainForm
             ' The panel takes the focus only when there is something to scroll.
             pnlImage.TabStop = pnlImage.AutoScroll
 
+            If picImage.Image IsNot Nothing Then picImage.Image.Dispose()
             picImage.Image = objCompositeImage
             picImage.Show()
 
@@ -391,6 +397,7 @@ Public Class MainForm
             pnlImage.AutoScroll = ((picImage.Width > pnlImage.Width) Or (picImage.Height > pnlImage.Height))
             pnlImage.TabStop = pnlImage.AutoScroll
 
+            If picImage.Image IsNot Nothing Then picImage.Image.Dispose()
             picImage.Image = objSelectedImage
             picImage.Show()
 
@@ -572,6 +579,11 @@ Public Class MainForm
             If result = DialogResult.Yes Then
                 '-- Save unsaved changes.
                 mniFileSaveAs_Click(sender, e)
+                ' A cancelled Save As leaves the changes unsaved, so the form stays open.
+                If mblnChanged Then
+                    e.Cancel = True
+                    Return
+                End If
             ElseIf result = DialogResult.Cancel Then
                 ' Cancel keeps the form open and leaves the palette editor as it is.
                 e.Cancel = True
@@ -668,6 +680,9 @@ Public Class MainForm
             ' and fire ValueChanged, which writes it into this frame until its own is set back.
             Dim intLeft As Integer = mobjAnmFile.FrameHorizontalOffset(lstFrames.SelectedIndex)
             Dim intTop As Integer = mobjAnmFile.FrameVerticalOffset(lstFrames.SelectedIndex)
+            ' Loading the offsets below is no user edit, so redraws are suppressed meanwhile.
+            Dim blnSupressRedrawFlag As Boolean = mblnSupressRedrawFlag
+            mblnSupressRedrawFlag = True
             updFrameLeft.Maximum = mobjAnmFile.Width - mobjAnmFile.FrameWidth(lstFrames.SelectedIndex)
             ' Maximum is set first because NumericUpDown rejects a Value above it. The range keeps
             ' the frame inside the canvas: canvas 320 wide with a 64-wide frame allows 0 to 256.
@@ -679,6 +694,7 @@ Public Class MainForm
             updFrameTop.Maximum = mobjAnmFile.Height - mobjAnmFile.FrameHeight(lstFrames.SelectedIndex)
             updFrameTop.Value = intTop
             updFrameTop.ReadOnly = (updFrameTop.Maximum = Decimal.Zero)
+            mblnSupressRedrawFlag = blnSupressRedrawFlag
             txtFrameWidth.Text = mobjAnmFile.FrameWidth(lstFrames.SelectedIndex).ToString(CultureInfo.CurrentUICulture)
             txtFrameHeight.Text = mobjAnmFile.FrameHeight(lstFrames.SelectedIndex).ToString(CultureInfo.CurrentUICulture)
             grpFrame.Visible = True
@@ -720,12 +736,13 @@ Public Class MainForm
 
         strErrorMessage = Nothing
 
-        ' Yes runs Save As. The open then goes ahead whatever that dialog returns.
+        ' Yes runs Save As. The open goes ahead only if that saved the file.
         If mblnChanged AndAlso (mobjAnmFile.FrameCount > 0) Then
             dlgResult = MessageBox.Show("The current ANM file has changed." + vbCrLf + vbCrLf + "Do you want to save the changes?", "Unsaved Changes Made", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
             If dlgResult = DialogResult.Yes Then
                 '-- Save unsaved changes.
                 mniFileSaveAs_Click(sender, e)
+                If mblnChanged Then Return
             ElseIf dlgResult = DialogResult.Cancel Then
                 Return
             End If
@@ -1293,13 +1310,22 @@ Public Class MainForm
 
     Private Sub updFrameLeft_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) _
             Handles updFrameLeft.ValueChanged
-        ' Also fires when a selection loads the stored offset, which writes the same value back.
+        ' Also fires when a selection loads the stored offset, which writes the same value back
+        ' while redraws are suppressed. Otherwise the user moved the frame.
         mobjAnmFile.FrameHorizontalOffset(lstFrames.SelectedIndex) = Convert.ToInt32(updFrameLeft.Value)
+        If Not mblnSupressRedrawFlag Then
+            SetChanged(True)
+            RedrawImages()
+        End If
     End Sub
 
     Private Sub updFrameTop_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) _
             Handles updFrameTop.ValueChanged
         mobjAnmFile.FrameVerticalOffset(lstFrames.SelectedIndex) = Convert.ToInt32(updFrameTop.Value)
+        If Not mblnSupressRedrawFlag Then
+            SetChanged(True)
+            RedrawImages()
+        End If
     End Sub
 
 #End Region

@@ -139,6 +139,11 @@ Public Class MainFormTests
         Click(mfrmMain.mniFileSave)
         Assert.Equal(bytImage, File.ReadAllBytes(InFolder("victim.png")))
         Assert.Equal(2, OpenAnm("victim.anm").FrameHeight(0))
+
+        '-- Yes to saving the changes, then a cancelled Save As, opens nothing.
+        mfrmMain.cboCompressed.SelectedIndex = 1
+        Click(mfrmMain.mniFileOpen, "Yes", Nothing)
+        Assert.Equal(PRODUCT_NAME & " - victim*", mfrmMain.Text)
     End Sub
 
     <Fact>
@@ -181,6 +186,11 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub ExitWithUnsavedChangesAsksFirst()
+        '-- Yes, then a cancelled Save As, keeps the window open.
+        NewAndAdd(Pattern(4, 4), Pattern(2, 2))
+        Click(mfrmMain.mniFileExit, "Yes", Nothing)
+        Assert.True(mfrmMain.Visible)
+
         For Each strAnswer As String In {"Cancel", "Yes", "No"}
             NewAndAdd(Pattern(4, 4), Pattern(2, 2))
             If strAnswer = "Yes" Then
@@ -258,6 +268,9 @@ Public Class MainFormTests
         Click(mfrmMain.mniFrameInsert, InFolder("c.anm"))
         mfrmMain.lstFrames.SelectedIndex = 0
         Click(mfrmMain.mniFrameReplace, InFolder("d.png"))
+        '-- A replace whose file does not load keeps the frame.
+        File.WriteAllText(InFolder("text.png"), "no image")
+        Click(mfrmMain.mniFrameReplace, InFolder("text.png"), "OK")
 
         Assert.Equal({"d", "c (001)", "c (002)", "b"}, FrameNames())
         Assert.Equal({"5", "8", "12", "3"}, FrameWidths())
@@ -313,6 +326,10 @@ Public Class MainFormTests
         Assert.Equal(bmpA.GetPixel(2, 1).ToArgb(), bmpPreview.GetPixel(2, 1).ToArgb())
         Assert.Equal(bmpB.GetPixel(1, 2).ToArgb(), bmpPreview.GetPixel(3, 3).ToArgb())
         Assert.Equal(bmpA.GetPixel(1, 0).ToArgb(), bmpPreview.GetPixel(1, 0).ToArgb())
+
+        '-- Moving a checked frame draws it at its new place.
+        mfrmMain.updFrameLeft.Value = 1
+        Assert.Equal(bmpB.GetPixel(1, 2).ToArgb(), CType(mfrmMain.picImage.Image, Bitmap).GetPixel(2, 3).ToArgb())
     End Sub
 
     <Fact>
@@ -327,14 +344,26 @@ Public Class MainFormTests
 
         Assert.Equal({0, 0, 3, 2}, {OpenAnm("moved.anm").FrameHorizontalOffset(0), OpenAnm("moved.anm").FrameVerticalOffset(0), OpenAnm("moved.anm").FrameHorizontalOffset(1), OpenAnm("moved.anm").FrameVerticalOffset(1)})
 
-        '-- Selecting a frame with a smaller range leaves its offsets as they were.
+        '-- Selecting a frame with a smaller range leaves its offsets as they were, and is no change.
         SaveImage("c.png", 6, 5)
         Click(mfrmMain.mniFrameAdd, InFolder("c.png"))
+        Click(mfrmMain.mniFileSave)
         mfrmMain.lstFrames.SelectedIndex = 1
         mfrmMain.lstFrames.SelectedIndex = 2
         Assert.Equal({0D, 0D}, {mfrmMain.updFrameLeft.Value, mfrmMain.updFrameTop.Value})
+        Assert.Equal(PRODUCT_NAME & " - moved", mfrmMain.Text)
         Click(mfrmMain.mniFileSave)
         Assert.Equal({3, 2, 0, 0}, {OpenAnm("moved.anm").FrameHorizontalOffset(1), OpenAnm("moved.anm").FrameVerticalOffset(1), OpenAnm("moved.anm").FrameHorizontalOffset(2), OpenAnm("moved.anm").FrameVerticalOffset(2)})
+
+        '-- Moving a frame is a change, and the ranges follow the frames' new extent.
+        mfrmMain.updFrameTop.Value = 1
+        Assert.Equal(PRODUCT_NAME & " - moved*", mfrmMain.Text)
+        mfrmMain.lstFrames.SelectedIndex = 0
+        Click(mfrmMain.mniFrameRemove)
+        mfrmMain.lstFrames.SelectedIndex = 0
+        mfrmMain.updFrameLeft.Value = 0
+        mfrmMain.lstFrames.SelectedIndex = 1
+        Assert.Equal(0D, mfrmMain.updFrameLeft.Maximum)
     End Sub
 
     <Fact>
