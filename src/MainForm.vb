@@ -16,8 +16,8 @@ Public Class MainForm
     ''' <summary>
     ''' Starts as True so that control events raised before Form_Load, when mobjAnmFile is still
     ''' Nothing, cannot redraw. The redraw routines also set it while they run to block nested
-    ''' redraws. Load and open routines set it so cboCompressed changes they make are not taken as
-    ''' user edits.
+    ''' redraws. Load and open routines, and a selection loading the frame's offsets, set it so the
+    ''' cboCompressed and offset changes they make are not taken as user edits.
     ''' </summary>
     Private mblnSupressRedrawFlag As Boolean = True
 
