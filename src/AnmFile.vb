@@ -404,7 +404,6 @@ Public Class AnmFile
     ''' Clears all frames from the current <see cref="AnmFile"/> instance.
     ''' </summary>
     Public Sub Clear()
-        Dim fc As Integer = mintFrameCount
         ' The palette is kept. Because the count is 0, the next Add or Insert rebuilds it or takes
         ' it over from the source.
         mintFrameCount = 0
@@ -509,7 +508,6 @@ Public Class AnmFile
         Dim b3 As Integer
         Dim offset As Integer
         Dim flags As Integer
-        Dim address As Integer
         Dim i1 As Integer
         Dim frameCount As Integer
         Dim frameSize() As Integer
@@ -599,12 +597,11 @@ Public Class AnmFile
                     "Invalid frame offset: " & _
                     frameAddress.ToString(Globalization.CultureInfo. _
                         InvariantCulture))
-            address = CInt(frameAddress)
-            frameOffset(i1) = address
+            frameOffset(i1) = CInt(frameAddress)
             ' A frame's data size is the gap to the next frame minus its own 8-byte header. The
             ' last frame runs to the end of the file.
             If i1 > 0 Then frameSize(i1 - 1) = _
-                address - frameOffset(i1 - 1) - 8
+                frameOffset(i1) - frameOffset(i1 - 1) - 8
         Next i1
         frameSize(frameCount - 1) = CInt(fs.Length) - _
             frameOffset(frameCount - 1) - 8
@@ -918,8 +915,6 @@ Public Class AnmFile
                     If l = 0 Then Return Nothing
                     For i = 0 To l - 1
                         If c2 = height Then
-                            If l > 255 Then
-                            End If
                             Return Nothing
                         End If
                         For k = 0 To 3
@@ -1182,14 +1177,8 @@ Public Class AnmFile
         g.Dispose()
         bdt = bmpDest.LockBits(area, _
             ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb)
-        Try
-            Runtime.InteropServices.Marshal.Copy(bdt.Scan0, arrfmt, _
-                0, ndx)
-        Catch ex As AccessViolationException
-            ndx = original.Width * original.Height * 4
-            Runtime.InteropServices.Marshal.Copy(bdt.Scan0, arrfmt, _
-                0, ndx)
-        End Try
+        Runtime.InteropServices.Marshal.Copy(bdt.Scan0, arrfmt, _
+            0, ndx)
         bmpDest.UnlockBits(bdt)
         Try
             For i = 0 To original.Height - 1
