@@ -506,7 +506,8 @@ Public Class AnmFile
         Dim b1 As Integer
         Dim b2 As Integer
         Dim b3 As Integer
-        Dim offset As Integer
+        Dim b4 As Integer
+        Dim alpha As Integer
         Dim flags As Integer
         Dim i1 As Integer
         Dim frameCount As Integer
@@ -535,12 +536,12 @@ Public Class AnmFile
             ' Pure blue is read with alpha 0 and every other entry as opaque. The file stores no
             ' alpha.
             If b1 = 255 AndAlso b2 = 0 AndAlso b3 = 0 Then
-                offset = 0
+                alpha = 0
             Else
-                offset = 255
+                alpha = 255
             End If
             mpalPalette.Entries(i1) = _
-                Color.FromArgb(offset, b3, b2, b1)
+                Color.FromArgb(alpha, b3, b2, b1)
         Next i1
         b1 = fs.ReadByte()
         b2 = fs.ReadByte()
@@ -578,15 +579,15 @@ Public Class AnmFile
             b1 = fs.ReadByte()
             b2 = fs.ReadByte()
             b3 = fs.ReadByte()
-            offset = fs.ReadByte()
+            b4 = fs.ReadByte()
             If b1 < 0 OrElse b2 < 0 OrElse _
-                b3 < 0 OrElse offset < 0 Then _
+                b3 < 0 OrElse b4 < 0 Then _
                 Throw New System.IO.EndOfStreamException( _
                     "Unexpected end of file.")
             ' The offset is built as Long so one with a high top byte cannot overflow before the
             ' range check.
             frameAddress = CLng(imagestart) + b1 + (CLng(b2) << 8) + _
-                (CLng(b3) << 16) + (CLng(offset) << 24)
+                (CLng(b3) << 16) + (CLng(b4) << 24)
             ' Each offset must leave room for an 8-byte header before the end of the file and lie
             ' at least 8 bytes after the previous one, so frames are stored in ascending order.
             If frameAddress < 776 + 16 * i1 OrElse _
@@ -709,7 +710,7 @@ Public Class AnmFile
         ' Writes the layout OpenFile reads. Each frame offset is patched into the table once that
         ' frame is appended.
         If path Is Nothing Then Throw New ArgumentNullException("path")
-        Dim h, w As Integer
+        Dim h, w, offset As Integer
         Dim dataBlock As List(Of Byte)
         Dim strPath As String = System.IO.Path.GetFullPath(path)
         ' The old file is deleted first because OpenWrite on an existing longer file would keep
@@ -741,12 +742,12 @@ Public Class AnmFile
         For i = 0 To mintFrameCount - 1
             ' The offset is relative to byte 772. With 2 frames the table ends at 780, so the
             ' first frame's offset is 8.
-            w = CInt(fs.Length) - 772
+            offset = CInt(fs.Length) - 772
             fs.Seek(772 + i * 4, System.IO.SeekOrigin.Begin)
-            fs.WriteByte(CByte(w And &HFF))
-            fs.WriteByte(CByte((w >> 8) And &HFF))
-            fs.WriteByte(CByte((w >> 16) And &HFF))
-            fs.WriteByte(CByte((w >> 24) And &HFF))
+            fs.WriteByte(CByte(offset And &HFF))
+            fs.WriteByte(CByte((offset >> 8) And &HFF))
+            fs.WriteByte(CByte((offset >> 16) And &HFF))
+            fs.WriteByte(CByte((offset >> 24) And &HFF))
             ' Returns to the end to append the frame header and data.
             fs.Seek(fs.Length, System.IO.SeekOrigin.Begin)
             fs.WriteByte(CByte(mintFrameLeft(i) And &HFF))
@@ -870,17 +871,17 @@ Public Class AnmFile
         Dim i, k As Integer
         Dim bmp As Bitmap
         Dim bdt As BitmapData
-        Dim l As Integer
-        Dim currMatch As Integer = 0
-        Dim c1 As Integer = 0
-        Dim c2 As Integer = 0
+        Dim runLength As Integer
+        Dim stripLeft As Integer = 0
+        Dim pos As Integer = 0
+        Dim row As Integer = 0
         Dim p As Integer
-        Dim blnAlmostSame As Boolean
+        Dim blnRunAllowed As Boolean
         Dim lastEncodeArr(3) As Byte
         Dim currEncodeArr(3) As Byte
         Dim imgarr(width * height - 1) As Byte
         Dim bitmapSize As Integer = width * height
-        blnAlmostSame = False
+        blnRunAllowed = False
         If compressed Then
             ' Compressed strips are 4 pixels wide, so width must be a multiple of 4. SaveFile pads
             ' widths to this.
@@ -898,72 +899,72 @@ Public Class AnmFile
                 ' A group that repeats the last literal group starts a run. The next byte gives 1
                 ' to 255 extra rows, and a 0 byte means 256 plus the byte after it. Example: G, G,
                 ' 5 writes G into 6 rows.
-                If blnAlmostSame AndAlso _
+                If blnRunAllowed AndAlso _
                     currEncodeArr(0) = lastEncodeArr(0) AndAlso _
                     currEncodeArr(1) = lastEncodeArr(1) AndAlso _
                     currEncodeArr(2) = lastEncodeArr(2) AndAlso _
                     currEncodeArr(3) = lastEncodeArr(3) _
                 Then
                     If p = array.Length Then Return Nothing
-                    l = array(p)
+                    runLength = array(p)
                     p += 1
-                    If l = 0 Then
+                    If runLength = 0 Then
                         If p = array.Length Then Return Nothing
-                        l = 256 + array(p)
+                        runLength = 256 + array(p)
                         p += 1
                     End If
-                    If l = 0 Then Return Nothing
-                    For i = 0 To l - 1
-                        If c2 = height Then
+                    If runLength = 0 Then Return Nothing
+                    For i = 0 To runLength - 1
+                        If row = height Then
                             Return Nothing
                         End If
                         For k = 0 To 3
-                            imgarr(c1) = currEncodeArr(k)
-                            c1 += 1
+                            imgarr(pos) = currEncodeArr(k)
+                            pos += 1
                         Next k
-                        c2 += 1
+                        row += 1
                         ' imgarr is row-major with a row length of width, so this steps to the
                         ' same strip in the next row.
-                        c1 += width - 4
+                        pos += width - 4
                     Next i
                     ' A run must be followed by a literal, so a third identical group is read as a
                     ' new literal, not as another run.
-                    blnAlmostSame = False
+                    blnRunAllowed = False
                 Else
-                    If c2 = height Then Return Nothing
+                    If row = height Then Return Nothing
                     For k = 0 To 3
-                        imgarr(c1) = currEncodeArr(k)
-                        c1 += 1
+                        imgarr(pos) = currEncodeArr(k)
+                        pos += 1
                     Next k
-                    c2 += 1
-                    c1 += width - 4
+                    row += 1
+                    pos += width - 4
                     lastEncodeArr(0) = currEncodeArr(0)
                     lastEncodeArr(1) = currEncodeArr(1)
                     lastEncodeArr(2) = currEncodeArr(2)
                     lastEncodeArr(3) = currEncodeArr(3)
-                    blnAlmostSame = True
+                    blnRunAllowed = True
                 End If
                 ' When a strip reaches the bottom, decoding continues at row 0 of the next strip.
-                ' blnAlmostSame is cleared so runs never cross strips. After the last strip c2
+                ' blnRunAllowed is cleared so runs never cross strips. After the last strip row
                 ' stays at height, so any extra data fails the checks above.
-                If c2 = height Then
-                    currMatch += 4
-                    c1 = currMatch
-                    If currMatch < width Then c2 = 0
-                    blnAlmostSame = False
+                If row = height Then
+                    stripLeft += 4
+                    pos = stripLeft
+                    If stripLeft < width Then row = 0
+                    blnRunAllowed = False
                 End If
             Loop
             ' Data must end exactly after the last strip. Short or long data yields Nothing, which
             ' OpenFile turns into an IOException.
-            If currMatch <> width OrElse c2 <> height Then
+            If stripLeft <> width OrElse row <> height Then
                 Return Nothing
             End If
         Else
             ' Uncompressed data is plain row-major palette indices, exactly width * height bytes.
             If array.Length <> bitmapSize Then Return Nothing
-            For c1 = 0 To bitmapSize - 1
-                imgarr(c1) = array(c1)
-            Next c1
+            For pos = 0 To bitmapSize - 1
+                imgarr(pos) = array(pos)
+            Next pos
         End If
         bmp = New Bitmap(width, height, PixelFormat.Format8bppIndexed)
         bmp.Palette = mpalPalette
@@ -1000,11 +1001,11 @@ Public Class AnmFile
         Dim bdt As BitmapData
         Dim currMatch As Integer = 0
         Dim matchSameColor As Boolean = False
-        Dim blnAlmostEqual As Boolean
+        Dim blnNewLiteral As Boolean
         Dim lastEncodeArr(3) As Byte
         Dim currEncodeArr(3) As Byte
         Dim l As Integer
-        Dim bytesNeeded As Integer
+        Dim countByte As Integer
         Dim imgarr(width * height - 1) As Byte
         bdt = bitmap.LockBits( _
             New Rectangle(0, 0, bitmap.Width, bitmap.Height), _
@@ -1074,10 +1075,10 @@ Public Class AnmFile
                             matchSameColor = False
                         End If
                         currMatch += 1
-                        blnAlmostEqual = False
+                        blnNewLiteral = False
                     Else
                         matchSameColor = False
-                        blnAlmostEqual = True
+                        blnNewLiteral = True
                     End If
                     ' A finished run is flushed as the repeated group plus its count. Counts of
                     ' 256 or more are written as 0 followed by count - 256, so 300 becomes 0, 44.
@@ -1085,17 +1086,17 @@ Public Class AnmFile
                         For k = 0 To 3
                             dataBlock.Add(lastEncodeArr(k))
                         Next k
-                        bytesNeeded = currMatch
-                        If bytesNeeded >= 256 Then
+                        countByte = currMatch
+                        If countByte >= 256 Then
                             dataBlock.Add(0)
-                            bytesNeeded -= 256
+                            countByte -= 256
                         End If
-                        dataBlock.Add(CByte(bytesNeeded))
+                        dataBlock.Add(CByte(countByte))
                     End If
                     ' A row that broke the run is written as a new literal. If the run ended only
                     ' because the strip ended, that row is already in the count and is not written
                     ' again.
-                    If blnAlmostEqual OrElse currMatch = 0 Then
+                    If blnNewLiteral OrElse currMatch = 0 Then
                         For k = 0 To 3
                             dataBlock.Add(currEncodeArr(k))
                         Next k
@@ -1128,12 +1129,12 @@ Public Class AnmFile
     Private Function EnforcePalette( _
         ByVal original As Bitmap) As Bitmap
 
-        Dim ndx As Integer
+        Dim argbSize As Integer
         Dim i, j As Integer
         Dim bdt As BitmapData
         Dim area As New Rectangle(0, 0, _
             original.Width, original.Height)
-        Dim arrfmt() As Byte
+        Dim arrArgb() As Byte
         Dim arrbmp() As Byte
         Dim bmpDest As Bitmap
         Dim g As Graphics
@@ -1141,9 +1142,9 @@ Public Class AnmFile
         Dim size As Integer
         Dim pos As Integer = 0
         Dim idx As Integer = 0
-        Dim blnDiffFound As Boolean = True
+        Dim blnSamePalette As Boolean = True
 
-        ' blnDiffFound stays True only when the source already has 256 entries equal to this
+        ' blnSamePalette stays True only when the source already has 256 entries equal to this
         ' palette. In that case its indices are kept as they are.
         If (Not original.Palette Is Nothing) _
             AndAlso _
@@ -1153,11 +1154,11 @@ Public Class AnmFile
                 If original.Palette.Entries(i).ToArgb <> _
                     mpalPalette.Entries(i).ToArgb _
                 Then
-                    blnDiffFound = False
+                    blnSamePalette = False
                     Exit For
                 End If
             Next i
-            If blnDiffFound Then
+            If blnSamePalette Then
                 Return CloneBitmap(original)
             End If
         End If
@@ -1165,8 +1166,8 @@ Public Class AnmFile
         ' destination at the row length that LockBits reports.
         stride = original.Width
         size = stride * original.Height
-        ndx = size * 4
-        arrfmt = New Byte(0 To ndx - 1) {}
+        argbSize = size * 4
+        arrArgb = New Byte(0 To argbSize - 1) {}
         arrbmp = New Byte(0 To size - 1) {}
         bmpDest = New Bitmap(original.Width, _
             original.Height, PixelFormat.Format32bppArgb)
@@ -1177,8 +1178,8 @@ Public Class AnmFile
         g.Dispose()
         bdt = bmpDest.LockBits(area, _
             ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb)
-        Runtime.InteropServices.Marshal.Copy(bdt.Scan0, arrfmt, _
-            0, ndx)
+        Runtime.InteropServices.Marshal.Copy(bdt.Scan0, arrArgb, _
+            0, argbSize)
         bmpDest.UnlockBits(bdt)
         Try
             For i = 0 To original.Height - 1
@@ -1186,7 +1187,7 @@ Public Class AnmFile
                     ' Format32bppArgb stores bytes as B, G, R, A, so pos + 3 is alpha. 32bpp rows
                     ' have no padding, so pos runs on across rows.
                     arrbmp(idx) = GetPaletteIndexForColor( _
-                        Color.FromArgb(arrfmt(pos + 3), arrfmt(pos + 2), arrfmt(pos + 1), arrfmt(pos)))
+                        Color.FromArgb(arrArgb(pos + 3), arrArgb(pos + 2), arrArgb(pos + 1), arrArgb(pos)))
                     pos += 4
                     idx += 1
                 Next j
@@ -1223,7 +1224,7 @@ Public Class AnmFile
         Dim r As Double
         Dim g As Double
         Dim b As Double
-        Dim idx As Double = Double.MaxValue
+        Dim minDiff As Double = Double.MaxValue
         Dim targetIdx As Integer
         Dim currdiff As Double
         Dim currColor As Color
@@ -1258,8 +1259,8 @@ Public Class AnmFile
             currdiff = ((r - currColor.R) * 0.114) ^ 2 + _
                 ((g - currColor.G) * 0.587) ^ 2 + _
                 ((b - currColor.B) * 0.299) ^ 2
-            If idx > currdiff Then
-                idx = currdiff
+            If minDiff > currdiff Then
+                minDiff = currdiff
                 targetIdx = ndx
             End If
         Next i
@@ -1279,20 +1280,21 @@ Public Class AnmFile
         ' colors.
         Dim bmp As Bitmap
         Dim palSuggest As New Dictionary(Of Integer, Integer)
-        Dim tmp1 As Integer
-        Dim tmp2() As Integer
-        Dim count1 As Integer
-        Dim count2() As Integer
+        Dim argb As Integer
+        Dim colors() As Integer
+        Dim count As Integer
+        Dim counts() As Integer
         Dim pick As Integer
-        Dim len As Integer = 1
+        Dim frameCount As Integer = 1
+        Dim swap As Integer
         Dim pixel As Color
         Dim sum(252) As Integer
         If ImageAnimator.CanAnimate(img) Then
-            len = img.GetFrameCount(FrameDimension.Time)
+            frameCount = img.GetFrameCount(FrameDimension.Time)
         End If
-        For b = 0 To len - 1
-            If len > 1 Then
-                img.SelectActiveFrame(FrameDimension.Time, b)
+        For frame = 0 To frameCount - 1
+            If frameCount > 1 Then
+                img.SelectActiveFrame(FrameDimension.Time, frame)
             End If
             bmp = New Bitmap(img)
             For j = 0 To img.Height - 1
@@ -1301,65 +1303,65 @@ Public Class AnmFile
                     ' Pixels below alpha 128 are left out, because they map to the transparent
                     ' entry 12 instead.
                     If pixel.A >= 128 Then
-                        tmp1 = pixel.ToArgb Or &HFF000000
-                        count1 = 0
-                        palSuggest.TryGetValue(tmp1, count1)
-                        count1 += 1
-                        palSuggest(tmp1) = count1
+                        argb = pixel.ToArgb Or &HFF000000
+                        count = 0
+                        palSuggest.TryGetValue(argb, count)
+                        count += 1
+                        palSuggest(argb) = count
                     End If
                 Next i
             Next j
             bmp.Dispose()
-        Next b
+        Next frame
         ' Black, white and blue get fixed entries below, so they are not counted as candidates.
         palSuggest.Remove(Color.Black.ToArgb)
         palSuggest.Remove(Color.White.ToArgb)
         palSuggest.Remove(Color.Blue.ToArgb)
         ' At least 253 slots are allocated, so the passes below can read slots 0 to 252 even with
         ' fewer colors. Unused slots hold 0.
-        count1 = Math.Max(palSuggest.Count, 253)
-        ReDim tmp2(count1 - 1)
-        ReDim count2(count1 - 1)
+        count = Math.Max(palSuggest.Count, 253)
+        ReDim colors(count - 1)
+        ReDim counts(count - 1)
         pick = 0
-        For Each tmp1 In palSuggest.Keys
-            tmp2(pick) = tmp1
-            count2(pick) = palSuggest(tmp1)
+        For Each argb In palSuggest.Keys
+            colors(pick) = argb
+            counts(pick) = palSuggest(argb)
             pick += 1
-        Next tmp1
+        Next argb
         For n = 0 To 252
-            tmp1 = tmp2(n)
-            count1 = count2(n)
+            argb = colors(n)
+            count = counts(n)
             For m = n + 1 To palSuggest.Count - 1
-                If count1 < count2(m) Then
-                    count1 = count2(m)
-                    tmp1 = tmp2(m)
-                    len = count1
-                    count2(m) = count2(n)
-                    count2(n) = len
-                    len = tmp1
-                    tmp2(m) = tmp2(n)
-                    tmp2(n) = len
+                If count < counts(m) Then
+                    count = counts(m)
+                    argb = colors(m)
+                    swap = count
+                    counts(m) = counts(n)
+                    counts(n) = swap
+                    swap = argb
+                    colors(m) = colors(n)
+                    colors(n) = swap
                 End If
             Next m
             ' sum is R + G + B of the color kept in slot n, so (200, 100, 50) gives 350.
-            sum(n) = (tmp1 And &HFF) + ((tmp1 >> 8) And &HFF) + _
-                ((tmp1 >> 16) And &HFF)
+            sum(n) = (argb And &HFF) + ((argb >> 8) And &HFF) + _
+                ((argb >> 16) And &HFF)
         Next n
         ' Reorders the 253 chosen colors by that sum, highest first. A zero sum is always swapped
         ' out, so black and empty slots end up last.
         For n = 0 To 251
-            tmp1 = tmp2(n)
-            count1 = sum(n)
+            argb = colors(n)
+            count = sum(n)
             For m = n + 1 To 252
-                If count1 = 0 OrElse count1 < sum(m) Then
-                    count1 = sum(m)
-                    tmp1 = tmp2(m)
-                    len = count1
+                If count = 0 OrElse count < sum(m) Then
+                    count = sum(m)
+                    argb = colors(m)
+                    swap = count
                     sum(m) = sum(n)
-                    sum(n) = len
-                    len = tmp1
-                    tmp2(m) = tmp2(n)
-                    tmp2(n) = len
+                    sum(n) = swap
+                    swap = argb
+                    colors(m) = colors(n)
+                    colors(n) = swap
                 End If
             Next m
         Next n
@@ -1373,7 +1375,7 @@ Public Class AnmFile
             ' The 253 other colors fill entries 13 to 255 and then wrap to 0 to 9 ((243 + 13) And
             ' 255 = 0), so every entry is replaced.
             mpalPalette.Entries((n + 13) And 255) = _
-                Color.FromArgb(tmp2(n))
+                Color.FromArgb(colors(n))
         Next n
         ' The palette changed, so the cached lookup is dropped.
         mintLastArgbIndex = -1
