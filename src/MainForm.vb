@@ -538,12 +538,12 @@ Public Class MainForm
     ''' </summary>
     Private Function GetFileName(ByVal dialog As FileDialog) As String
         If dialog.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-            Dim fileName As String = Path.GetDirectoryName(dialog.FileName)
-            ofdOpenAnm.InitialDirectory = fileName
-            ofdOpenFrame.InitialDirectory = fileName
-            sfdSaveAllFrames.InitialDirectory = fileName
-            sfdSaveAnm.InitialDirectory = fileName
-            sfdSaveFrame.InitialDirectory = fileName
+            Dim folder As String = Path.GetDirectoryName(dialog.FileName)
+            ofdOpenAnm.InitialDirectory = folder
+            ofdOpenFrame.InitialDirectory = folder
+            sfdSaveAllFrames.InitialDirectory = folder
+            sfdSaveAnm.InitialDirectory = folder
+            sfdSaveFrame.InitialDirectory = folder
 
             Dim file As FileInfo = New FileInfo(dialog.FileName)
             ' For an existing file the path is taken from the directory listing, so it has the
