@@ -47,7 +47,7 @@ Public Class AnmFile
         Initialize(anm)
     End Sub
     ''' <summary>
-    ''' Gets the number of colors used in the palette of this GRP file.
+    ''' Gets the number of colors used in the palette of this .ANM file.
     ''' </summary>
     Public ReadOnly Property ColorCount() As Integer
         Get
@@ -800,7 +800,7 @@ Public Class AnmFile
     ''' Applies this palette to the specified <see cref="Bitmap"/>.
     ''' </summary>
     ''' <param name="bmp">The <see cref="Bitmap"/> to change the palette.</param>
-    Private Sub ApplyPaletteToBitmap(ByRef bmp As Bitmap)
+    Private Sub ApplyPaletteToBitmap(ByVal bmp As Bitmap)
         Dim bdt As BitmapData = bmp.LockBits( _
             New Rectangle(
                 0, 0, bmp.Width, bmp.Height), _
@@ -845,7 +845,7 @@ Public Class AnmFile
         Return pal
     End Function
     ''' <summary>
-    ''' Decodes a frame images.
+    ''' Decodes a frame image.
     ''' </summary>
     ''' <param name="width">The width of the image, in pixels.</param>
     ''' <param name="height">The height of the image, in pixels.</param>
@@ -983,7 +983,7 @@ Public Class AnmFile
     ''' </summary>
     ''' <param name="width">The width of the image, in pixels.</param>
     ''' <param name="height">The height of the image, in pixels.</param>
-    ''' <param name="bitmap">The bitdap image to encode.</param>
+    ''' <param name="bitmap">The bitmap image to encode.</param>
     ''' <param name="compressed">A <see cref="Boolean"/> value that determines
     ''' whether this data is compressed or uncompressed.</param>
     ''' <returns>A <see cref="List(Of T)"/> of <see cref="Byte"/> values that
