@@ -1286,7 +1286,6 @@ Public Class AnmFile
         Dim counts() As Integer
         Dim pick As Integer
         Dim frameCount As Integer = 1
-        Dim swap As Integer
         Dim pixel As Color
         Dim sum(252) As Integer
         If ImageAnimator.CanAnimate(img) Then
@@ -1335,12 +1334,10 @@ Public Class AnmFile
                 If count < counts(m) Then
                     count = counts(m)
                     argb = colors(m)
-                    swap = count
                     counts(m) = counts(n)
-                    counts(n) = swap
-                    swap = argb
+                    counts(n) = count
                     colors(m) = colors(n)
-                    colors(n) = swap
+                    colors(n) = argb
                 End If
             Next m
             ' sum is R + G + B of the color kept in slot n, so (200, 100, 50) gives 350.
@@ -1356,12 +1353,10 @@ Public Class AnmFile
                 If count = 0 OrElse count < sum(m) Then
                     count = sum(m)
                     argb = colors(m)
-                    swap = count
                     sum(m) = sum(n)
-                    sum(n) = swap
-                    swap = argb
+                    sum(n) = count
                     colors(m) = colors(n)
-                    colors(n) = swap
+                    colors(n) = argb
                 End If
             Next m
         Next n
